@@ -27,6 +27,13 @@ Public Class frmProgress
         StartThreads()
     End Sub
 
+    Private Sub StartThreads()
+        _Injector = New CodeInjector(_AssemblyPath)
+        _codeInjectionThread = New Thread(AddressOf _Injector.Inject)
+        _codeInjectionThread.Start()
+        Timer1.Start()
+    End Sub
+
     Private Sub Injector_CodeInjectionStart(ByVal sender As Object, ByVal e As CodeInjection.Framework.StartEventArgs) Handles _Injector.CodeInjectionStart
         ' Maximum is set first because setting Value outside Minimum to Maximum throws.
         UpdateProgressBarMax(e.TotalTypesToBeAnalysede)
