@@ -122,6 +122,9 @@ Public Class frmProgress
     End Sub
 
     Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click
+        ' Releasing the injector detaches this form from CodeInjector's Shared events, so a later
+        ' injection does not call into the closed form.
+        _Injector = Nothing
         Me.Close()
     End Sub
 
