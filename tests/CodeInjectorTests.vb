@@ -74,14 +74,14 @@ Public Class CodeInjectorTests
 
         Assert.Empty(_events)
         Assert.False(File.Exists(missing))
+        Dim backup = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "CodeInjection", Path.GetFileName(missing))
+        Assert.False(File.Exists(backup))
     End Sub
 
     <Fact>
     Public Sub Inject_MarkedMethodWithoutBody_ReportsFailure()
         ' This test assembly holds MarkedWithoutBody, whose abstract method has no body to rewrite.
-        Dim folder = Path.Combine(Path.GetTempPath(), "CodeInjectionTests", Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
-        Dim copy = Path.Combine(folder, "Tests.dll")
+        Dim copy = Path.Combine(SampleCopy.NewFolder(), "Tests.dll")
         File.Copy(GetType(CodeInjectorTests).Assembly.Location, copy)
         Dim original = File.ReadAllBytes(copy)
 

@@ -1,13 +1,14 @@
-Imports System.Diagnostics
-
 ''' <summary>
 ''' Copies the built sample, with the framework beside it, into a new temp folder.
 ''' </summary>
 Module SampleCopy
 
+    Function NewFolder() As String
+        Return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "CodeInjectionTests", Guid.NewGuid().ToString("N"))).FullName
+    End Function
+
     Function Make() As String
-        Dim folder = Path.Combine(Path.GetTempPath(), "CodeInjectionTests", Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
+        Dim folder = NewFolder()
         For Each name In {"Sample.exe", "CodeInjection.Framework.dll", "Mono.Cecil.dll"}
             File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name), Path.Combine(folder, name))
         Next
