@@ -55,15 +55,18 @@ Public Class CodeInjectorTests
         Assert.Equal({"Method System.Int32 Sample.Calculator::Add(System.Int32,System.Int32) True",
                       "Method System.Int32 Sample.Calculator::Multiply(System.Int32,System.Int32) True",
                       "Method System.Int32 Sample.Calculator::Subtract(System.Int32,System.Int32) False",
-                      "Method System.Void Sample.Calculator::.ctor() False"},
+                      "Method System.Void Sample.Calculator::.ctor() False",
+                      "Method System.Void Sample.Calculator::Divide(System.Int32,System.Int32) True"},
                      _events.Where(Function(e) e.StartsWith("Method ")).OrderBy(Function(e) e, StringComparer.Ordinal))
-        Assert.Equal({"Finish True", "Finish False"}, _events.Skip(_events.Count - 2))
+        Assert.Equal({"Finish True"}, _events.Where(Function(e) e.StartsWith("Finish ")))
+        Assert.Equal("Finish True", _events.Last())
 
-        Assert.Equal("Add = 5" & vbLf & "Multiply = 6" & vbLf & "Subtract = -1" & vbLf, before)
+        Assert.Equal("Add = 5" & vbLf & "Multiply = 6" & vbLf & "Subtract = -1" & vbLf & "Divide: b is 0" & vbLf, before)
         Dim after = SampleCopy.Run(exe)
         Assert.Equal("ConsoleHandler: begin Add" & vbLf & "ConsoleHandler: end Add" & vbLf & "Add = 5" & vbLf &
                      "SecondHandler: begin Multiply on " & Environment.MachineName & vbLf & "SecondHandler: end Multiply" & vbLf & "Multiply = 6" & vbLf &
-                     "Subtract = -1" & vbLf, after)
+                     "Subtract = -1" & vbLf &
+                     "ConsoleHandler: begin Divide" & vbLf & "Divide: b is 0" & vbLf & "ConsoleHandler: end Divide" & vbLf, after)
     End Sub
 
     <Fact>

@@ -80,7 +80,19 @@ Public Class CodeInjector
         ' two new instructions: a body of 5 becomes 7, and index 6 is still the original last
         ' instruction.
         InjectCodeOnMethod(beforeExecuteToInjectRef, 0, targetMethod, getContextMethod)
+        Dim lastInstruction As Instruction = targetMethod.Body.Instructions(targetMethod.Body.Instructions.Count - 1)
         InjectCodeOnMethod(afterExecuteToInjectRef, targetMethod.Body.Instructions.Count - 1, targetMethod, getContextMethod)
+
+        ' Branches and handler ends that pointed at the last instruction now point at the end
+        ' pair, so an early return also runs the end hook.
+        Dim endPair As Instruction = targetMethod.Body.Instructions(targetMethod.Body.Instructions.Count - 3)
+        For Each instruction As Instruction In targetMethod.Body.Instructions
+            If instruction.Operand Is lastInstruction Then instruction.Operand = endPair
+            If TypeOf instruction.Operand Is Instruction() Then instruction.Operand = Array.ConvertAll(CType(instruction.Operand, Instruction()), Function(t) If(t Is lastInstruction, endPair, t))
+        Next
+        For Each handler As ExceptionHandler In targetMethod.Body.ExceptionHandlers
+            If handler.HandlerEnd Is lastInstruction Then handler.HandlerEnd = endPair
+        Next
     End Sub
 
     ''' <summary>
@@ -175,6 +187,7 @@ Public Class CodeInjector
         Dim tempAssemblyPath As String = String.Empty
         Dim newAssembly As AssemblyDefinition
         Dim typecount As Integer
+        Dim finished As Boolean
         If (Not TryBackupSourceAssembly(_sourceAssemblyPath, tempAssemblyPath)) Then
             Exit Sub
         End If
@@ -189,6 +202,7 @@ Public Class CodeInjector
             ' source.
             newAssembly.Write(tempAssemblyPath)
             If (TryOverriteSourceAssembly(tempAssemblyPath, _sourceAssemblyPath)) Then
+                finished = True
                 OnCodeInjectionFinish(True, tempAssemblyPath, typecount)
             Else
                 OnCodeInjectionFailed("Injected Assembly was not created.")
@@ -196,9 +210,9 @@ Public Class CodeInjector
         Catch ex As Exception
             OnCodeInjectionFailed("Injected Assembly was not created due to the following error: " + ex.ToString())
         Finally
-            ' Runs on every path once the Try is entered, with success False. After a success,
-            ' subscribers get the True finish followed by this one.
-            OnCodeInjectionFinish(False, tempAssemblyPath, typecount)
+            ' Runs on every path once the Try is entered, with success False, unless the True
+            ' finish was raised.
+            If Not finished Then OnCodeInjectionFinish(False, tempAssemblyPath, typecount)
         End Try
     End Sub
 

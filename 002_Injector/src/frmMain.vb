@@ -29,6 +29,7 @@ Public Class frmMain
         Dim f As New frmProgress(txtAssemblyPath.Text)
 
         f.ShowDialog()
+        f.Dispose()
     End Sub
 
     Private Sub txtAssemblyPath_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtAssemblyPath.TextChanged

@@ -11,6 +11,7 @@ Module Program
         Console.WriteLine("Add = {0}", calculator.Add(2, 3))
         Console.WriteLine("Multiply = {0}", calculator.Multiply(2, 3))
         Console.WriteLine("Subtract = {0}", calculator.Subtract(2, 3))
+        calculator.Divide(2, 0)
     End Sub
 
 End Module
@@ -31,6 +32,15 @@ Public Class Calculator
     Public Function Subtract(ByVal a As Integer, ByVal b As Integer) As Integer
         Return a - b
     End Function
+
+    <CodeInjection()>
+    Public Sub Divide(ByVal a As Integer, ByVal b As Integer)
+        If b = 0 Then
+            Console.WriteLine("Divide: b is 0")
+            Return
+        End If
+        Console.WriteLine("Divide = {0}", a \ b)
+    End Sub
 
 End Class
 
