@@ -68,7 +68,6 @@ Public Class CodeInjector
         Dim beforeExecuteToInjectRef As MethodReference
         Dim afterExecuteToInjectRef As MethodReference
         Dim getContextMethod As MethodReference
-        Dim il As ILProcessor = targetMethod.Body.GetILProcessor()
 
         ' Import creates references inside the target module. The rewritten assembly therefore
         ' needs this framework assembly at run time.
@@ -102,17 +101,17 @@ Public Class CodeInjector
     ''' IInvocationContext and return nothing. An index outside the body throws, and Inject
     ''' reports it.
     ''' </summary>
-    Private Shared Sub InjectCodeOnMethod(ByVal methodToBeInjectedRef As MethodReference, ByVal positionOnTargetMethod As Integer, ByVal targetmethod As MethodDefinition, ByVal getContextMethodRef As MethodReference)
+    Private Shared Sub InjectCodeOnMethod(ByVal methodToBeInjectedRef As MethodReference, ByVal positionOnTargetMethod As Integer, ByVal targetMethod As MethodDefinition, ByVal getContextMethodRef As MethodReference)
 
-        Dim il As ILProcessor = targetmethod.Body.GetILProcessor()
-        Dim firstIstruction As Instruction
-        Dim whatIntroduce2 As Instruction
-        Dim whatIntroduce As Instruction = il.Create(OpCodes.Call, getContextMethodRef)
-        whatIntroduce2 = il.Create(OpCodes.Call, methodToBeInjectedRef)
+        Dim il As ILProcessor = targetMethod.Body.GetILProcessor()
+        Dim targetInstruction As Instruction
+        Dim hookCall As Instruction
+        Dim getContextCall As Instruction = il.Create(OpCodes.Call, getContextMethodRef)
+        hookCall = il.Create(OpCodes.Call, methodToBeInjectedRef)
         Try
-            firstIstruction = targetmethod.Body.Instructions(positionOnTargetMethod)
-            il.InsertBefore(firstIstruction, whatIntroduce)
-            il.InsertAfter(whatIntroduce, whatIntroduce2)
+            targetInstruction = targetMethod.Body.Instructions(positionOnTargetMethod)
+            il.InsertBefore(targetInstruction, getContextCall)
+            il.InsertAfter(getContextCall, hookCall)
         Catch ex As Exception
             Throw
         End Try
@@ -122,7 +121,7 @@ Public Class CodeInjector
     ''' Returns False without raising an event when the rewritten file is missing. Delete and
     ''' Move failures are reported through CodeInjectionFailed.
     ''' </summary>
-    Private Function TryOverriteSourceAssembly(ByVal newlyCreatedAssemblyPath As String, ByRef sourceAssemblyPath As String) As Boolean
+    Private Function TryOverwriteSourceAssembly(ByVal newlyCreatedAssemblyPath As String, ByRef sourceAssemblyPath As String) As Boolean
         If (Not File.Exists(newlyCreatedAssemblyPath)) Then
             Return False
         End If
@@ -186,7 +185,7 @@ Public Class CodeInjector
     Public Sub Inject()
         Dim tempAssemblyPath As String = String.Empty
         Dim newAssembly As AssemblyDefinition
-        Dim typecount As Integer
+        Dim typeCount As Integer
         Dim finished As Boolean
         If (Not TryBackupSourceAssembly(_sourceAssemblyPath, tempAssemblyPath)) Then
             Exit Sub
@@ -194,16 +193,16 @@ Public Class CodeInjector
 
         newAssembly = AssemblyDefinition.ReadAssembly(tempAssemblyPath)
         ' Counts only the module's top-level types, matching the loop that analyses them.
-        typecount = newAssembly.MainModule.Types.Count
+        typeCount = newAssembly.MainModule.Types.Count
         Try
-            OnCodeInjectionStart(typecount)
+            OnCodeInjectionStart(typeCount)
             InjectCodeIfPossible(newAssembly)
             ' Written back to the same path it was read from. It is then moved over the
             ' source.
             newAssembly.Write(tempAssemblyPath)
-            If (TryOverriteSourceAssembly(tempAssemblyPath, _sourceAssemblyPath)) Then
+            If (TryOverwriteSourceAssembly(tempAssemblyPath, _sourceAssemblyPath)) Then
                 finished = True
-                OnCodeInjectionFinish(True, tempAssemblyPath, typecount)
+                OnCodeInjectionFinish(True, tempAssemblyPath, typeCount)
             Else
                 OnCodeInjectionFailed("Injected Assembly was not created.")
             End If
@@ -212,7 +211,7 @@ Public Class CodeInjector
         Finally
             ' Runs on every path once the Try is entered, with success False, unless the True
             ' finish was raised.
-            If Not finished Then OnCodeInjectionFinish(False, tempAssemblyPath, typecount)
+            If Not finished Then OnCodeInjectionFinish(False, tempAssemblyPath, typeCount)
         End Try
     End Sub
 
@@ -267,8 +266,8 @@ Public Class CodeInjector
     Private Shared Sub OnCodeInjectionStart(ByVal totalTypes As Integer)
         RaiseEvent CodeInjectionStart(Nothing, New StartEventArgs(totalTypes))
     End Sub
-    Private Shared Sub OnCodeInjectionFinish(ByVal Sucess As Boolean, ByVal location As String, ByVal totalTypes As Integer)
-        RaiseEvent CodeInjectionFinish(Nothing, New FinishEventArgs(Sucess, location, totalTypes))
+    Private Shared Sub OnCodeInjectionFinish(ByVal success As Boolean, ByVal location As String, ByVal totalTypes As Integer)
+        RaiseEvent CodeInjectionFinish(Nothing, New FinishEventArgs(success, location, totalTypes))
     End Sub
 
     Private Shared Sub OnBeforeInjectMethod(ByVal methodName As String, ByVal canInstrument As Boolean, ByVal reason As InjectMethodEventArgs.eReason)
