@@ -12,19 +12,16 @@ Public Class Helpers
     Private Shared _methodHandlers As New Dictionary(Of String, IMethodHandler)
 
     Public Shared Function GetContextForMethod() As IInvocationContext
-        Dim context As InvocationContext
-
         SyncLock _MethodContextSyncLock
-            context = New InvocationContext(GetCallingMethod(), Guid.Empty)
-            Return context
+            Return New InvocationContext(GetCallingMethod(), Guid.Empty)
         End SyncLock
 
     End Function
 
     Private Shared Function GetCallingMethod() As MethodBase
         For i = 1 To 4
-            Dim currentMethodInfo = New StackFrame(i)
-            Dim currentMethod = CType(currentMethodInfo.GetMethod(), MethodBase)
+            Dim frame = New StackFrame(i)
+            Dim currentMethod = frame.GetMethod()
             Dim methodClass = currentMethod.DeclaringType
 
 
@@ -43,7 +40,7 @@ Public Class Helpers
         ' Re-entry on the same thread is allowed because SyncLock uses Monitor.
         SyncLock (_OnMethodRaisedSyncLock)
             Dim methodHandler As IMethodHandler = Nothing
-            If TryGetMethodHandlers(context, methodHandler) Then
+            If TryGetMethodHandler(context, methodHandler) Then
                 If Not methodHandler Is Nothing Then
                     methodHandler.MethodBegin(context)
                 End If
@@ -57,7 +54,7 @@ Public Class Helpers
     ''' type, nothing is cached, so the reflection lookup repeats on every call. The cache is
     ''' touched only under _OnMethodRaisedSyncLock.
     ''' </summary>
-    Private Shared Function TryGetMethodHandlers(context As IInvocationContext, ByRef handler As IMethodHandler) As Boolean
+    Private Shared Function TryGetMethodHandler(context As IInvocationContext, ByRef handler As IMethodHandler) As Boolean
         Dim methodName = String.Format("{0}.{1}", context.TargetMethod.DeclaringType.FullName, context.Name)
 
         If Not _methodHandlers.TryGetValue(methodName, handler) Then
@@ -93,7 +90,7 @@ Public Class Helpers
 
         SyncLock (_OnMethodRaisedSyncLock)
             Dim methodHandler As IMethodHandler = Nothing
-            If TryGetMethodHandlers(context, methodHandler) Then
+            If TryGetMethodHandler(context, methodHandler) Then
                 If Not methodHandler Is Nothing Then
                     methodHandler.MethodEnd(context)
                 End If
