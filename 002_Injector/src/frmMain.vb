@@ -3,20 +3,20 @@ Imports System.IO
 Public Class frmMain
 
     Private Sub btnBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowse.Click
-        Dim o As New OpenFileDialog
+        Dim dialog As New OpenFileDialog
         Dim result As DialogResult
 
-        o.Filter = "Executables *.exe|*.exe| Class Libraries *.dll|*.dll"
-        o.FilterIndex = 0
-        o.DefaultExt = "exe"
-        o.Multiselect = False
-        o.CheckFileExists = True
-        o.CheckPathExists = True
+        dialog.Filter = "Executables *.exe|*.exe| Class Libraries *.dll|*.dll"
+        dialog.FilterIndex = 0
+        dialog.DefaultExt = "exe"
+        dialog.Multiselect = False
+        dialog.CheckFileExists = True
+        dialog.CheckPathExists = True
 
-        result = o.ShowDialog
+        result = dialog.ShowDialog
 
         If result = Windows.Forms.DialogResult.OK Then
-            txtAssemblyPath.Text = o.FileName
+            txtAssemblyPath.Text = dialog.FileName
         Else
             ' Cancelling leaves any earlier path in the box untouched.
             MsgBox("A valid Assembly was not specified.")
@@ -37,7 +37,7 @@ Public Class frmMain
         btnInject.Enabled = File.Exists(txtAssemblyPath.Text)
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
     End Sub
 
