@@ -10,9 +10,9 @@ Friend Class Machine
     Private _OsVersion As String = String.Empty
     Private _Platform As String = String.Empty
 
-    Public Sub New(ByVal computerName As String, ByVal oSName As String, ByVal osVersion As String, ByVal platform As String)
+    Public Sub New(ByVal computerName As String, ByVal osName As String, ByVal osVersion As String, ByVal platform As String)
         _computerName = computerName
-        _OSName = oSName
+        _OSName = osName
         _OsVersion = osVersion
         _Platform = platform
     End Sub
